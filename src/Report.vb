@@ -1,14 +1,14 @@
 Option Explicit On
 
 Imports System.Drawing.Image
-Imports RedSkyCommon.ClsGlobal
+Imports BrisaLinCommon.ClsGlobal
 Imports System.IO
 Imports C1.C1Preview
 Imports C1.Win.C1Report
 Imports C1.C1Preview.Export
 Imports C1.C1Excel
 Imports C1.Win.C1FlexGrid.Classic
-Imports RedSkyCommon
+Imports BrisaLinCommon
 
 ''' <summary>
 ''' Base for each printed report. The public constructor loads the report settings and both
@@ -40,7 +40,7 @@ Public MustInherit Class Report
     Public Sub New(ByRef glob As ClsGlobal)
         ' Must be set before loadPics, which reads the logo path and saves settings through
         ' this shared instance.
-        RedSkyCommonclsGlobal_definst = glob
+        BrisaLinCommonclsGlobal_definst = glob
         moFormatObj = New ClsFormat()
         ' Get the report settings
         moFormatObj.GetReportsettings("Red Sky")
@@ -60,7 +60,7 @@ Public MustInherit Class Report
     ''' </summary>
     Private Sub loadPics()
         Dim redSkyLogo As String = Application.StartupPath + "\Images\RedSkyRep.bmp"
-        Dim companyLogo As String = RedSkyCommonclsGlobal_definst.Settings.LogoPath
+        Dim companyLogo As String = BrisaLinCommonclsGlobal_definst.Settings.LogoPath
         Dim isLoaded As Boolean = True
 
         Try
@@ -92,8 +92,8 @@ Public MustInherit Class Report
                         PicCoLogo = FromFile(redSkyLogo)
                         ' Saving the program logo path means later reports find a file at the
                         ' stored path and skip this message.
-                        RedSkyCommonclsGlobal_definst.Settings.LogoPath = redSkyLogo
-                        RedSkyCommonclsGlobal_definst.Settings.Save()
+                        BrisaLinCommonclsGlobal_definst.Settings.LogoPath = redSkyLogo
+                        BrisaLinCommonclsGlobal_definst.Settings.Save()
                     End If
                 End If
             Else

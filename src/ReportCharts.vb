@@ -150,7 +150,7 @@ Public Class ReportCharts
             footerTable.Cells(0, 1).RenderObject.Style.TextAlignVert = CType(moFormatObj.RPFtrAlignment, AlignVertEnum)
 
             Dim footerImage As New RenderImage
-            footerImage.Image = PicBrisaLin
+            footerImage.Image = PicRedSky
             footerTable.Cells(0, 2).RenderObject = footerImage
             ' The footer logo column is fixed at 14pt wide; the other two columns share the
             ' remaining width.

@@ -82,9 +82,9 @@ Public Class ReportDot
         rt.Cells(0, 2).RenderObject = New RenderText("")
 
         ' Usable height is the page height minus the top and bottom margins and the footer.
-        ' FooterHeight is taken as pixels and converted to twips here.
+        ' FooterHeight is in inches, as CalcSize measures it, and is converted to twips here.
         Dim pageHeightTwips As Integer = CInt(pl.PageSettings.Height.ConvertUnit(UnitTypeEnum.Twip) _
-                                - pl.PageSettings.TopMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.BottomMargin.ConvertUnit(UnitTypeEnum.Twip) - New Unit(FooterHeight, UnitTypeEnum.Pixel).ConvertUnit(UnitTypeEnum.Twip))
+                                - pl.PageSettings.TopMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.BottomMargin.ConvertUnit(UnitTypeEnum.Twip) - New Unit(FooterHeight, UnitTypeEnum.Inch).ConvertUnit(UnitTypeEnum.Twip))
         ' Keeps the picture's aspect ratio. For example, an 800×600 picture on 10000 twips of
         ' height gets a width of 13333 twips.
         Dim pageWidthTwips As Integer = CInt(pageHeightTwips / _dotReportPicture.Height * _dotReportPicture.Width)

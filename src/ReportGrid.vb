@@ -143,7 +143,7 @@ Public Class ReportGrid
 			' This is the logo width that keeps its aspect ratio at the header height less the
 			' 100-twip bottom padding. For a 1000-twip header and a 100 x 50 pixel logo at 15
 			' twips per pixel, the width is 900 / 750 * 1500 = 1800 twips.
-			Dim amt As Integer = (New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100) / VB6.PixelsToTwipsY(PicCoLogo.Height) * VB6.PixelsToTwipsX(PicCoLogo.Width)
+			Dim amt As Integer = (New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100) / VB6.PixelsToTwipsY(PicCoLogo.Height) * VB6.PixelsToTwipsX(PicCoLogo.Width)
 			' The logo column is capped at 42% of the printable width, so 10000 twips allows at
 			' most 4200.
 			Dim nxAmt As Integer = (PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip)) * 0.42
@@ -177,7 +177,7 @@ Public Class ReportGrid
 			otbl.Cells(0, 1).RenderObject.Style.TextAlignVert = moFormatObj.RPFtrAlignment
 
 			opic = New C1.C1Preview.RenderImage
-			opic.Image = PicBrisaLin
+			opic.Image = PicRedSky
 			otbl.Cells(0, 2).RenderObject = opic
 			' This fixed 14-point column holds the small footer image.
 			otbl.Cols(2).Size = New C1.C1Preview.Unit(14, C1.C1Preview.UnitTypeEnum.Point)
@@ -208,11 +208,11 @@ Public Class ReportGrid
 
 			' These are dashed margin guides for the header, body and footer areas, each spanning
 			' the printable width.
-			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, PageLayout1.PageSettings.TopMargin, New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
+			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, PageLayout1.PageSettings.TopMargin, New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
 			regArea.Children.Add(rct)
-			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, New C1.C1Preview.Unit(100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - moFormatObj.RPMarginFooter, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
+			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, New C1.C1Preview.Unit(100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - moFormatObj.RPMarginFooter, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
 			regArea.Children.Add(rct)
-			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, New C1.C1Preview.Unit(100 + moFormatObj.RPMarginFooter, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
+			rct = New RenderRectangle(PageLayout1.PageSettings.LeftMargin, New C1.C1Preview.Unit(100 + moFormatObj.RPMarginFooter, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef("1pt", Color.Black, System.Drawing.Drawing2D.DashStyle.Dash))
 			regArea.Children.Add(rct)
 
 			' The guide rectangles are the first three children only when RPShowMargins is set.
@@ -240,13 +240,13 @@ Public Class ReportGrid
 			' below the page header and the bottom edge just above the page footer. b and s are
 			' top-left and top-right; W and z are bottom-left and bottom-right.
 			b = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
-						  New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
+						  New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
 			s = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
-						New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
+						New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
 			W = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
-						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
+						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
 			z = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
-						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Document).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
+						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
 
 			' A new area is needed because the first one is already the watermark. The borders go
 			' on the overlay, which is drawn over the page content.
