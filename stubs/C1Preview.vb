@@ -80,13 +80,6 @@ Namespace C1.C1Preview
                     Return 300
             End Select
         End Function
-
-        ''' <summary>
-        ''' A plain number is in the document's default unit, the inch.
-        ''' </summary>
-        Public Shared Widening Operator CType(ByVal value As Double) As Unit
-            Return New Unit(value, UnitTypeEnum.Inch)
-        End Operator
     End Structure
 
     Public Structure SizeD
@@ -327,8 +320,9 @@ Namespace C1.C1Preview
         ''' </summary>
         Friend Overrides Function MeasureContent(ByVal width As Double, ByVal font As Font) As SizeD
             If Image Is Nothing Then Return New SizeD()
-            Dim w As Double = Image.Width / Image.HorizontalResolution
-            Dim h As Double = Image.Height / Image.VerticalResolution
+            ' A bitmap made in memory may hold no resolution: it is then the screen's, 96 dpi.
+            Dim w As Double = Image.Width / If(Image.HorizontalResolution > 0, Image.HorizontalResolution, 96)
+            Dim h As Double = Image.Height / If(Image.VerticalResolution > 0, Image.VerticalResolution, 96)
             If w > width AndAlso width > 0 Then
                 h *= width / w
                 w = width
@@ -674,8 +668,7 @@ Namespace C1.C1Preview
 
         ''' <summary>
         ''' Lays the body's objects out one below the other on pages, and sets each object's
-        ''' FirstFragment and LastFragment to the pages it starts and ends on. Page 1 uses
-        ''' PageLayouts.FirstPage where set, later pages PageLayouts.Default.
+        ''' FirstFragment and LastFragment to the 0-based pages it starts and ends on.
         ''' </summary>
         Public Sub Generate()
             Dim page As Integer = 0
@@ -698,9 +691,13 @@ Namespace C1.C1Preview
             Next
         End Sub
 
+        ''' <summary>
+        ''' Page 1 takes FirstPage, later pages Default; where one is not set the other serves, and
+        ''' where neither is, the document's own PageLayout.
+        ''' </summary>
         Private Function LayoutOf(ByVal page As Integer) As PageLayout
-            If page = 0 AndAlso PageLayouts.FirstPage IsNot Nothing Then Return PageLayouts.FirstPage
-            Return If(PageLayouts.Default, PageLayout)
+            If page = 0 Then Return If(If(PageLayouts.FirstPage, PageLayouts.Default), PageLayout)
+            Return If(If(PageLayouts.Default, PageLayouts.FirstPage), PageLayout)
         End Function
 
         Private Function PageWidth(ByVal page As Integer) As Double
