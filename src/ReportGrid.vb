@@ -398,9 +398,9 @@ Public Class ReportGrid
 		otbl.CellStyle.Padding.Right = New C1.C1Preview.Unit(50, C1.C1Preview.UnitTypeEnum.Twip)
 
 		otbl.ColumnSizingMode = C1.C1Preview.TableSizingModeEnum.Absolute
-		otbl.Cols(0).Size = CType(moFormatObj.RPDescWidth, C1.C1Preview.Unit)
+		otbl.Cols(0).Size = New C1.C1Preview.Unit(moFormatObj.RPDescWidth, C1.C1Preview.UnitTypeEnum.Twip)
 		For i = 1 To otbl.Cols.Count - 1
-			otbl.Cols(i).Size = CType(moFormatObj.RPDataWidth, C1.C1Preview.Unit)
+			otbl.Cols(i).Size = New C1.C1Preview.Unit(moFormatObj.RPDataWidth, C1.C1Preview.UnitTypeEnum.Twip)
 		Next
 		' Total width is in twips. For example, a 3000-twip description plus 13 data columns of
 		' 900 gives 14700.
