@@ -123,15 +123,15 @@ Namespace C1.Win.C1Chart
         End Function
     End Class
 
-    ''' <summary>A placed part of the chart: its Location where set, else where the layout put it.</summary>
+    ''' <summary>
+    ''' A placed part of the chart: its Location and Size where set, else where the layout put it.
+    ''' </summary>
     Public Class ChartPart
-        Friend LocationSet As Boolean
+        Private _locationSet, _sizeSet As Boolean
         Private _location As Point
+        Private _size As Size
 
         Public ReadOnly Property Style As New Style()
-        Public Property Visible As Boolean = True
-        ''' <summary>The measured size of the part's text, as of the last layout.</summary>
-        Public Property Size As Size
 
         Public Property Location As Point
             Get
@@ -139,22 +139,38 @@ Namespace C1.Win.C1Chart
             End Get
             Set(ByVal value As Point)
                 _location = value
-                LocationSet = True
+                _locationSet = True
             End Set
         End Property
 
-        Friend Sub Place(ByVal auto As Point)
-            If Not LocationSet Then _location = auto
+        Public Property Size As Size
+            Get
+                Return _size
+            End Get
+            Set(ByVal value As Size)
+                _size = value
+                _sizeSet = True
+            End Set
+        End Property
+
+        Friend Sub PlaceAt(ByVal auto As Point)
+            If Not _locationSet Then _location = auto
+        End Sub
+
+        Friend Sub SizeTo(ByVal auto As Size)
+            If Not _sizeSet Then _size = auto
         End Sub
     End Class
 
     Public Class Title
         Inherits ChartPart
+        Public Property Visible As Boolean = True
         Public Property Text As String = ""
     End Class
 
     Public Class Legend
         Inherits ChartPart
+        Public Property Visible As Boolean = True
         Public Property Compass As CompassEnum
         Public Property Orientation As LegendOrientationEnum
     End Class
@@ -165,41 +181,13 @@ Namespace C1.Win.C1Chart
     End Class
 
     Public Class ChartArea
-        Friend LocationSet, SizeSet As Boolean
-        Private _location As Point
-        Private _size As Size
+        Inherits ChartPart
 
         Public ReadOnly Property AxisX As New Axis()
         Public ReadOnly Property AxisY As New Axis()
         Public ReadOnly Property Margins As New Margins()
-        Public ReadOnly Property Style As New Style()
         Public ReadOnly Property PlotArea As New PlotArea()
         Public Property Inverted As Boolean
-
-        Public Property Location As Point
-            Get
-                Return _location
-            End Get
-            Set(ByVal value As Point)
-                _location = value
-                LocationSet = True
-            End Set
-        End Property
-
-        Public Property Size As Size
-            Get
-                Return _size
-            End Get
-            Set(ByVal value As Size)
-                _size = value
-                SizeSet = True
-            End Set
-        End Property
-
-        Friend Sub Place(ByVal auto As Rectangle)
-            If Not LocationSet Then _location = auto.Location
-            If Not SizeSet Then _size = New Size(auto.Right - _location.X, auto.Bottom - _location.Y)
-        End Sub
     End Class
 
     Public Class ChartDataArray
@@ -289,17 +277,18 @@ Namespace C1.Win.C1Chart
         End Function
 
         Private Sub Arrange(ByVal g As Graphics, ByVal size As Size)
-            Header.Size = If(Header.Visible, Measure(g, Header.Text, Header.Style.Font), Size.Empty)
-            Header.Place(New Point((size.Width - Header.Size.Width) \ 2, 0))
+            Header.SizeTo(If(Header.Visible, Measure(g, Header.Text, Header.Style.Font), Size.Empty))
+            Header.PlaceAt(New Point((size.Width - Header.Size.Width) \ 2, 0))
             Dim legendWidth As Integer = 0
             Dim lineHeight As Integer = Measure(g, "X", Legend.Style.Font).Height
             For Each s As ChartDataSeries In Series
                 legendWidth += lineHeight + 4 + Measure(g, s.Label, Legend.Style.Font).Width + 8
             Next
-            Legend.Size = If(Legend.Visible, New Size(legendWidth, lineHeight), Size.Empty)
-            Legend.Place(New Point((size.Width - legendWidth) \ 2, Header.Location.Y + Header.Size.Height))
+            Legend.SizeTo(If(Legend.Visible, New Size(legendWidth, lineHeight), Size.Empty))
+            Legend.PlaceAt(New Point((size.Width - legendWidth) \ 2, Header.Location.Y + Header.Size.Height))
             Dim top As Integer = Math.Max(Header.Location.Y + Header.Size.Height, Legend.Location.Y + Legend.Size.Height)
-            ChartArea.Place(Rectangle.FromLTRB(0, top, size.Width, size.Height))
+            ChartArea.PlaceAt(New Point(0, top))
+            ChartArea.SizeTo(New Size(size.Width - ChartArea.Location.X, size.Height - ChartArea.Location.Y))
 
             ' The plot is the chart area less the Y annotations on the left and the X labels below.
             Dim y As Axis = ChartArea.AxisY, x As Axis = ChartArea.AxisX

@@ -175,12 +175,7 @@ Namespace C1.C1Preview
     End Class
 
     Public Class PageNumberingChange
-        Public ReadOnly Property Mode As PageNumberingChangeModeEnum
-        Public ReadOnly Property Value As Integer
-
         Public Sub New(ByVal mode As PageNumberingChangeModeEnum, ByVal value As Integer)
-            Me.Mode = mode
-            Me.Value = value
         End Sub
     End Class
 
@@ -357,14 +352,10 @@ Namespace C1.C1Preview
         Inherits RenderObject
 
         Public ReadOnly Property Line As LineDef
-        Public ReadOnly Property X2 As Unit
-        Public ReadOnly Property Y2 As Unit
 
         Public Sub New(ByVal x1 As Unit, ByVal y1 As Unit, ByVal x2 As Unit, ByVal y2 As Unit, ByVal line As LineDef)
             X = x1
             Y = y1
-            Me.X2 = x2
-            Me.Y2 = y2
             Me.Line = line
         End Sub
     End Class
