@@ -335,9 +335,9 @@ Public Class Chart
             ' the height from the top. At 400 px wide that is about 9 px.
             C1Chart1.Legend.Location = New System.Drawing.Point(CInt((C1Chart1.Size.Width - C1Chart1.Legend.Size.Width) - (C1Chart1.Size.Width * 0.023)), CInt(C1Chart1.Size.Height * 0.013))
             If (C1Chart1.Header.Visible) Then
-                ' Wraps the title a word at a time until it fits left of the legend. Each pass
-                ' must re-render so Header.Size is current.
-                While (C1Chart1.Header.Size.Width > (C1Chart1.Size.Width - C1Chart1.Legend.Size.Width - (C1Chart1.Size.Width * 0.023)))
+                ' Wraps the title a word at a time until it fits left of the legend, or until
+                ' wrapping changes it no more. Each pass must re-render so Header.Size is current.
+                While (C1Chart1.Header.Size.Width > (C1Chart1.Size.Width - C1Chart1.Legend.Size.Width - (C1Chart1.Size.Width * 0.023))) And SplitTitle(C1Chart1.Header.Text) <> C1Chart1.Header.Text
                     C1Chart1.Header.Text = SplitTitle(C1Chart1.Header.Text)
                     RefreshChart()
                 End While
@@ -357,7 +357,7 @@ Public Class Chart
         Else
             If (C1Chart1.Header.Visible) Then
                 ' Without a legend the title may use the full width less 10 px.
-                While (C1Chart1.Header.Size.Width > C1Chart1.Size.Width - 10)
+                While (C1Chart1.Header.Size.Width > C1Chart1.Size.Width - 10) And SplitTitle(C1Chart1.Header.Text) <> C1Chart1.Header.Text
                     C1Chart1.Header.Text = SplitTitle(C1Chart1.Header.Text)
                     RefreshChart()
                 End While
@@ -498,8 +498,8 @@ NoMoreChecking:
 
     ''' <summary>
     ''' In a stacked chart the limits come from each category's total. A negative cell offset by
-    ''' positives in the same category therefore does not lower the min. CDbl throws on a cell that
-    ''' is not a number.
+    ''' positives in the same category therefore does not lower the min. Val reads a cell that is
+    ''' not a number as 0, as the plotted data does.
     ''' </summary>
     Private Sub CheckHighScaleValue()
 
@@ -521,12 +521,12 @@ NoMoreChecking:
                             _VerticalMinValue = value
                         End If
                     Else
-                        If _VerticalMaxValue < CDbl(_ChartData(S, i)) Then
-                            _VerticalMaxValue = CDbl(_ChartData(S, i))
+                        If _VerticalMaxValue < Val(_ChartData(S, i)) Then
+                            _VerticalMaxValue = Val(_ChartData(S, i))
                         End If
 
-                        If _VerticalMinValue > CDbl(_ChartData(S, i)) Then
-                            _VerticalMinValue = CDbl(_ChartData(S, i))
+                        If _VerticalMinValue > Val(_ChartData(S, i)) Then
+                            _VerticalMinValue = Val(_ChartData(S, i))
                         End If
                     End If
                 Next
@@ -1000,15 +1000,14 @@ NoMoreChecking:
     End Sub
 
     ''' <summary>
-    ''' Sums all series in one category to get its stacked height. CInt rounds halves to even, so
-    ''' 12.5 gives 12.
+    ''' Sums all series in one category to get its stacked height.
     ''' </summary>
-    Private Function getMaxValue(ByVal index As Integer) As Integer
+    Private Function getMaxValue(ByVal index As Integer) As Double
         Dim total As Double = 0
         For S As Integer = 1 To _ChartData.GetUpperBound(0)
-            total += CDbl(_ChartData(S, index))
+            total += Val(_ChartData(S, index))
         Next
-        Return CInt(total)
+        Return total
     End Function
 #Region "Properties"
     Public WriteOnly Property IsPercentage() As Boolean

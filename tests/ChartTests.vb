@@ -50,6 +50,10 @@ Public Class ChartTests
         Assert.Equal({20.0, 5}, {y.Max, y.UnitMajor})
         Assert.Equal(AnnotationMethodEnum.Mixed, y.AnnoMethod)
         Assert.Contains(y.ValueLabels, Function(l) l.NumericValue = 0 AndAlso l.GridLine)
+
+        ' A blank cell counts as 0 in the scale, as it does in the bars.
+        Dim blank = {New String() {"A", "B"}, New String() {"35", ""}}
+        Assert.Equal({40.0, 40}, {Draw(blank).ChartArea.AxisY.Max, Draw(blank, stacked:=True).ChartArea.AxisY.Max})
     End Sub
 
     <Fact>
@@ -79,6 +83,12 @@ Public Class ChartTests
         Assert.Contains(Environment.NewLine, c1.Header.Text)
         Assert.True(c1.Header.Size.Width <= 400 - c1.Legend.Size.Width - 400 * 0.023)
         Assert.Equal(Enumerable.Range(1, 20).Select(Function(i) i.ToString()), c1.ChartArea.AxisX.ValueLabels.Select(Function(l) l.Text))
+
+        ' A word wider than the room left of the legend ends the wrapping on a line of its own.
+        Dim word As String = "Supercalifragilisticexpialidocious"
+        Dim drawing As Task(Of C1Chart) = Task.Run(Function() Draw({New String() {"A"}, New String() {"3"}, New String() {"4"}}, title:="Lamb " & word))
+        Assert.True(drawing.Wait(TimeSpan.FromSeconds(30)))
+        Assert.Equal("Lamb" & Environment.NewLine & word, drawing.Result.Header.Text)
     End Sub
 
     <Fact>
