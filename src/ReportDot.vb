@@ -88,6 +88,12 @@ Public Class ReportDot
         ' Keeps the picture's aspect ratio. For example, an 800×600 picture on 10000 twips of
         ' height gets a width of 13333 twips.
         Dim pageWidthTwips As Integer = CInt(pageHeightTwips / _dotReportPicture.Height * _dotReportPicture.Width)
+        ' A picture too wide for that is fitted to the usable width instead, its height scaled with it.
+        Dim usableWidthTwips As Integer = CInt(pl.PageSettings.Width.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.LeftMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.RightMargin.ConvertUnit(UnitTypeEnum.Twip))
+        If pageWidthTwips > usableWidthTwips Then
+            pageHeightTwips = CInt(usableWidthTwips / _dotReportPicture.Width * _dotReportPicture.Height)
+            pageWidthTwips = usableWidthTwips
+        End If
 
         ' Splits the width left over beside the picture equally between the two side columns,
         ' which centres the picture.

@@ -322,6 +322,8 @@ Public Class ReportGrid
 					C += 1
 				End If
 			Next
+			' y is the last printed row, so the rows added below follow it with no gap.
+			y = C - 1
 		Else
 			For j = 0 To y
 				For i = 0 To x
@@ -343,7 +345,7 @@ Public Class ReportGrid
 		End If
 
 		' The bank balance date row is added only when the report header is exactly "Cash Flow".
-		' It is written at report row Grid.Rows.
+		' It is written at the report row after the last printed row.
 		If _reportHeader = "Cash Flow" Then
 			y = y + 1
 			For i = 0 To x

@@ -113,6 +113,13 @@ Public Class ReportTests
         Assert.InRange(height + footer.CalcSize(New Unit(10, UnitTypeEnum.Inch), Unit.Auto).Height * 1440, printable - 20, printable + 20)
         Dim width As Double = ps.Width.ConvertUnit(UnitTypeEnum.Twip) - ps.LeftMargin.ConvertUnit(UnitTypeEnum.Twip) - ps.RightMargin.ConvertUnit(UnitTypeEnum.Twip)
         Assert.InRange(2 * side + height / 600 * 800, width - 3, width + 3)
+
+        ' A widescreen picture takes the whole width, its row the height that keeps its shape.
+        report.DotReportPicture = New Bitmap(1920, 1080)
+        report.MakeDoc(doc)
+        table = CType(doc.Body.Children(0), RenderTable)
+        Assert.Equal(0, table.Cols(0).Size.ConvertUnit(UnitTypeEnum.Twip), 6)
+        Assert.InRange(table.Rows(0).Size.ConvertUnit(UnitTypeEnum.Twip), width / 1920 * 1080 - 3, width / 1920 * 1080 + 3)
     End Sub
 
     <Fact>
@@ -124,7 +131,8 @@ Public Class ReportTests
         report.MakeDoc(doc)
         Dim table As RenderObject = doc.Body.Children(1)
         Assert.Equal({"Description", "01   A", "02   C"}, {Text(table, 0, 0), Text(table, 1, 0), Text(table, 2, 0)})
-        Assert.Null(CType(table, RenderTable).Cells(3, 0).RenderObject)
+        ' The printed rows, then the 1-twip row that closes each page, with no empty rows between.
+        Assert.Equal(4, CType(table, RenderTable).Rows.Count)
 
         report.CheckHeaders = False
         report.MakeDoc(doc)
