@@ -30,7 +30,7 @@ Public Class ReportCharts
     Private _initialHeaderFontSize As Integer
     Private _initialFooterFontSize As Integer
     Private _colors() As Color
-    Private _descriptionColumnNumber As Integer
+    Private _firstDataColumnNumber As Integer
     Private _chart As New Chart(Chart.ChartTypeEnum.BarChart_Column)
 
     Public Sub New(ByRef glob As ClsGlobal)
@@ -47,7 +47,7 @@ Public Class ReportCharts
     Public Overrides Function MakeDoc(ByVal doc As C1PrintDocument) As String
         ' Chart data starts after the hidden columns plus two leading columns; SetChart reads
         ' every column from here to the end.
-        _descriptionColumnNumber = HiddenColumns + 2
+        _firstDataColumnNumber = HiddenColumns + 2
 
         doc.Clear()
         doc.Style.Font = New Font("Arial", 8)
@@ -389,10 +389,10 @@ Public Class ReportCharts
                          stacked As Boolean, isPercent As Boolean, isCurrency As Boolean, _
                          drawLegend As Boolean, size As Chart.ChartSizeEnum)
         ' VB array bounds are inclusive, so this holds seriesCount + 1 rows and one column per
-        ' grid column from the description column to the last. Row 0 takes the grid's heading row
+        ' grid column from the first data column to the last. Row 0 takes the grid's heading row
         ' and rows 1..seriesCount take the matching data rows. More matching rows than seriesCount
         ' overflows the array.
-        Dim values(seriesCount, Grid.Cols - _descriptionColumnNumber - 1) As String
+        Dim values(seriesCount, Grid.Cols - _firstDataColumnNumber - 1) As String
         Dim seriesOptions As New ArrayList
         Dim seriesIndex As Integer
         'Set the data values and series options
@@ -403,11 +403,11 @@ Public Class ReportCharts
             ' whatever its order value. Other rows are kept only when column 7 lies in
             ' lowOrder..highOrder inclusive.
             If rowIndex = 0 Or Grid.ValueMatrix(rowIndex, 7) >= lowOrder And Grid.ValueMatrix(rowIndex, 7) <= highOrder Then
-                For colIndex = _descriptionColumnNumber To Grid.Cols - 1
+                For colIndex = _firstDataColumnNumber To Grid.Cols - 1
                     If rowIndex = 0 Then
-                        values(seriesIndex, colIndex - _descriptionColumnNumber) = Grid.TextMatrix(rowIndex, colIndex)
+                        values(seriesIndex, colIndex - _firstDataColumnNumber) = Grid.TextMatrix(rowIndex, colIndex)
                     Else
-                        values(seriesIndex, colIndex - _descriptionColumnNumber) = mvCheckVal(Grid.TextMatrix(rowIndex, colIndex))
+                        values(seriesIndex, colIndex - _firstDataColumnNumber) = mvCheckVal(Grid.TextMatrix(rowIndex, colIndex))
                     End If
                 Next colIndex
                 seriesIndex += 1
