@@ -107,7 +107,7 @@ Public Class Chart
     Private Sub C1Chart1_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles C1Chart1.Paint
         With Me.C1Chart1.ChartArea.AxisX
             Dim nLabels As Integer = .ValueLabels.Count
-            Dim Cellwidth As Integer = CInt(Math.Round(CDbl(Me.C1Chart1.ChartArea.PlotArea.Size.Width) / CDbl(nLabels)))
+            Dim Cellwidth As Integer = CInt(Math.Round(Me.C1Chart1.ChartArea.PlotArea.Size.Width / nLabels))
             Dim i As Integer
             For i = 0 To nLabels - 1
                 Dim vl As C1.Win.C1Chart.ValueLabel = .ValueLabels(i)
@@ -372,7 +372,7 @@ Public Class Chart
         RefreshChart()
 
         'now with the correct size we can start formatting X axis values'
-        ch = CInt(Math.Round(CDbl(C1Chart1.ChartArea.PlotArea.Size.Width) / CDbl(_ChartData.GetUpperBound(1) + 1)))
+        ch = CInt(Math.Round(C1Chart1.ChartArea.PlotArea.Size.Width / (_ChartData.GetUpperBound(1) + 1)))
 
         ' ch now holds the width of one category cell; a 700 px plot with 10 categories gives 70.
         ' S is reused as the fitting stage and is never reset per label, so a later label starts

@@ -106,7 +106,7 @@ Public Class ReportDot
         rt.Cols(2).Size = New Unit(marginTwips, UnitTypeEnum.Twip)
 
         ' The footer's date column starts 230 twips inside the picture's left edge.
-        CType(doc.PageLayouts.Default.PageFooter, RenderTable).Cols(0).Size = New Unit(CType(marginTwips + 230, Integer), UnitTypeEnum.Twip)
+        CType(doc.PageLayouts.Default.PageFooter, RenderTable).Cols(0).Size = New Unit(marginTwips + 230, UnitTypeEnum.Twip)
 
         doc.Body.Children.Add(rt)
 
