@@ -132,8 +132,7 @@ Public Class ReportGrid
 		' rather than as a page header.
 		doc.Body.Children.Add(otbl)
 		' The header is measured at the page width less the left and right margins, in twips.
-		Dim sz As SizeD = CType(otbl, C1.C1Preview.RenderObject).CalcSize(New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), Unit.Auto)
-		HeaderHeight = sz.Height
+		HeaderHeight = otbl.CalcSize(New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), Unit.Auto).Height
 		If Not IsExporting Then
 
 			doc.Body.Children.Remove(otbl)
@@ -143,12 +142,12 @@ Public Class ReportGrid
 			' This is the logo width that keeps its aspect ratio at the header height less the
 			' 100-twip bottom padding. For a 1000-twip header and a 100 x 50 pixel logo at 15
 			' twips per pixel, the width is 900 / 750 * 1500 = 1800 twips.
-			Dim amt As Integer = (New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100) / VB6.PixelsToTwipsY(PicCoLogo.Height) * VB6.PixelsToTwipsX(PicCoLogo.Width)
+			Dim logoWidth As Integer = (New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 100) / VB6.PixelsToTwipsY(PicCoLogo.Height) * VB6.PixelsToTwipsX(PicCoLogo.Width)
 			' The logo column is capped at 42% of the printable width, so 10000 twips allows at
 			' most 4200.
-			Dim nxAmt As Integer = (PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip)) * 0.42
-			Dim lowAmt As Integer = Math.Min(amt, nxAmt)
-			otbl.Cols(1).Size = New C1.C1Preview.Unit(lowAmt, C1.C1Preview.UnitTypeEnum.Twip)
+			Dim maxLogoWidth As Integer = (PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip)) * 0.42
+			Dim logoColumnWidth As Integer = Math.Min(logoWidth, maxLogoWidth)
+			otbl.Cols(1).Size = New C1.C1Preview.Unit(logoColumnWidth, C1.C1Preview.UnitTypeEnum.Twip)
 			' The logo cell spans the title, owner and farm rows.
 			otbl.Cells(0, 1).SpanRows = 3
 
@@ -186,9 +185,7 @@ Public Class ReportGrid
 			otbl.Style.Borders.All = Nothing
 			otbl.Style.Padding.Top = New C1.C1Preview.Unit(100, C1.C1Preview.UnitTypeEnum.Twip)
 			doc.Body.Children.Add(otbl)
-			Dim sz2 As SizeD = CType(otbl, C1.C1Preview.RenderObject).CalcSize(New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), Unit.Auto)
-
-			FooterHeight = sz2.Height
+			FooterHeight = otbl.CalcSize(New C1.C1Preview.Unit(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip), C1.C1Preview.UnitTypeEnum.Twip), Unit.Auto).Height
 			doc.Body.Children.Remove(otbl)
 			PageLayout1.PageFooter = otbl
 			' The footer margin is applied after measuring, so FooterHeight excludes
@@ -234,18 +231,17 @@ Public Class ReportGrid
 
 
 		If moFormatObj.RPPageBorder <> PageBorderStyle.None Then
-			Dim b As Point
-			Dim s As Point, W As Point, z As Point
+			Dim topLeft As Point
+			Dim topRight As Point, bottomLeft As Point, bottomRight As Point
 			' Border corners sit 50 twips outside the printable width, with the top edge just
-			' below the page header and the bottom edge just above the page footer. b and s are
-			' top-left and top-right; W and z are bottom-left and bottom-right.
-			b = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
+			' below the page header and the bottom edge just above the page footer.
+			topLeft = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
 						  New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
-			s = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
+			topRight = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
 						New C1.C1Preview.Unit(HeaderHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + PageLayout1.PageSettings.TopMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50)
-			W = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
+			bottomLeft = New Point(PageLayout1.PageSettings.LeftMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - 50, _
 						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
-			z = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
+			bottomRight = New Point(PageLayout1.PageSettings.Width.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.RightMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50, _
 						PageLayout1.PageSettings.Height.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - PageLayout1.PageSettings.BottomMargin.ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) - New C1.C1Preview.Unit(FooterHeight, C1.C1Preview.UnitTypeEnum.Inch).ConvertUnit(C1.C1Preview.UnitTypeEnum.Twip) + 50)
 
 			' A new area is needed because the first one is already the watermark. The borders go
@@ -256,24 +252,22 @@ Public Class ReportGrid
 			regArea.X = C1.C1Preview.Unit.Empty
 			regArea.Y = C1.C1Preview.Unit.Empty
 			Dim sLineSize As String
-			Dim lngLine As Integer
-			lngLine = moFormatObj.RPLineWidth
 			' Only whole points are used, so a width of 2 gives "2pt".
-			sLineSize = lngLine.ToString & "pt"
+			sLineSize = moFormatObj.RPLineWidth.ToString & "pt"
 
 			Select Case moFormatObj.RPPageBorder
 				Case PageBorderStyle.Bottom
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(W.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(W.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(bottomLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
 				Case PageBorderStyle.Top
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(b.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(b.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(topLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
 				Case PageBorderStyle.BottomAndTop
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(W.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(W.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(b.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(b.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(bottomLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(topLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
 				Case PageBorderStyle.Box
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(W.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(W.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(b.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(b.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(b.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(b.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(W.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(W.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
-					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(s.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(s.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(z.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(bottomLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(topLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(topLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomLeft.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomLeft.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
+					regArea.Children.Add(New RenderLine(New C1.C1Preview.Unit(topRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(topRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.X, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.Unit(bottomRight.Y, C1.C1Preview.UnitTypeEnum.Twip), New C1.C1Preview.LineDef(sLineSize, ColorTranslator.FromOle(moFormatObj.RPLineColour))))
 
 				Case PageBorderStyle.None
 
