@@ -87,19 +87,19 @@ Public Class ReportDot
                                 - pl.PageSettings.TopMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.BottomMargin.ConvertUnit(UnitTypeEnum.Twip) - New Unit(FooterHeight, UnitTypeEnum.Inch).ConvertUnit(UnitTypeEnum.Twip))
         ' Keeps the picture's aspect ratio. For example, an 800×600 picture on 10000 twips of
         ' height gets a width of 13333 twips.
-        Dim pageWidthTwips As Integer = CInt(pageHeightTwips / _dotReportPicture.Height * _dotReportPicture.Width)
+        Dim pictureWidthTwips As Integer = CInt(pageHeightTwips / _dotReportPicture.Height * _dotReportPicture.Width)
         ' A picture too wide for that is fitted to the usable width instead, its height scaled with it.
         Dim usableWidthTwips As Integer = CInt(pl.PageSettings.Width.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.LeftMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.RightMargin.ConvertUnit(UnitTypeEnum.Twip))
-        If pageWidthTwips > usableWidthTwips Then
+        If pictureWidthTwips > usableWidthTwips Then
             pageHeightTwips = CInt(usableWidthTwips / _dotReportPicture.Width * _dotReportPicture.Height)
-            pageWidthTwips = usableWidthTwips
+            pictureWidthTwips = usableWidthTwips
         End If
 
         ' Splits the width left over beside the picture equally between the two side columns,
         ' which centres the picture.
         Dim marginTwips As Integer = CInt((pl.PageSettings.Width.ConvertUnit(UnitTypeEnum.Twip) _
                                 - pl.PageSettings.LeftMargin.ConvertUnit(UnitTypeEnum.Twip) - pl.PageSettings.RightMargin.ConvertUnit(UnitTypeEnum.Twip) _
-                                - pageWidthTwips) / 2)
+                                - pictureWidthTwips) / 2)
         rt.Rows(0).Size = New Unit(pageHeightTwips, UnitTypeEnum.Twip)
 
         rt.Cols(0).Size = New Unit(marginTwips, UnitTypeEnum.Twip)
